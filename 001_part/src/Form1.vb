@@ -349,6 +349,7 @@ Public Class Form1
             For nn = 1 To 13
                 DB1(hei).sum1(nn - 1) = CInt(sqrdr("itm" & nn)).ToString("#,##0").PadLeft(12)
             Next
+            DB1(hei).breakpoint = 0
             hei = hei + 1
         Loop
         DBcount1 = hei
@@ -426,6 +427,7 @@ Public Class Form1
             For nn = 1 To 13
                 DB1(hei).sum1(nn - 1) = CInt(sqrdr("itm" & nn)).ToString("#,##0").PadLeft(12)
             Next
+            DB1(hei).breakpoint = 0
             hei = hei + 1
         Loop
         DBcount1 = hei
@@ -574,6 +576,7 @@ Public Class Form1
             For nn = 1 To 12
                 DB1(hei).sum1(nn - 1) = CInt(sqrdr("itm" & nn)).ToString("#,##0").PadLeft(12)
             Next
+            DB1(hei).breakpoint = 0
             hei = hei + 1
         Loop
         DBcount1 = hei
