@@ -279,6 +279,8 @@ Public Class Form1
 
                 ' 改ページする場合
                 e.HasMorePages = True
+                fnt2.Dispose()
+                mate.Dispose()
 
                 Return
             End If
@@ -287,6 +289,8 @@ Public Class Form1
         e.HasMorePages = False
         ' Reset so the next preview or print starts again from the first row.
         startIndex = 0
+        fnt2.Dispose()
+        mate.Dispose()
 
     End Sub
 

@@ -294,6 +294,7 @@ Public Class Form1
         e.HasMorePages = False
         'ページ番号を初期化
         DBno1 = 0
+        Mytxt_title10.Dispose()
     End Sub
 
     Private Sub Getmeisai()
