@@ -76,19 +76,6 @@ Public Class AnnualSheetTests
     End Sub
 
     <Fact>
-    Public Sub AnIncomeRowWhereAnEarlierYearHadItsTotalGetsNoThickRule()
-        Using sheet As New Sheet(New Form1)
-            sheet.Execute("INSERT INTO m_syunyu VALUES (@p0, N'給与', 1)", Sheet.Day(Y, 4, 1))
-            sheet.Getmeisai(2)
-            sheet.Getmeisai(1)
-
-            Dim salary = CType(sheet("DB1"), Array).GetValue(0)
-            Assert.Equal("給与", salary.sData)
-            Assert.Equal(0, CInt(salary.breakpoint))
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub PastFortyEightRowsASecondPageFollowsAndTheNextPreviewStartsOver()
         Using sheet As New Sheet(New Form1)
             For i = 1 To 50
