@@ -120,8 +120,8 @@ Public Class Form1
         Dim itmline As Integer
 
 
-        Dim Mytxt_title16 As New Font("ＭＳ ゴシック", 10)
-        Dim Mytxt_title10 As New Font("ＭＳ ゴシック", 7)
+        Dim Mytxt_title10 As New Font("ＭＳ ゴシック", 10)
+        Dim Mytxt_title7 As New Font("ＭＳ ゴシック", 7)
 
         'マージン情報を取得
         Dim mb As Rectangle = e.MarginBounds
@@ -130,12 +130,12 @@ Public Class Form1
         Dim txtTop As Integer = mb.Top
         ' Row height is the 7pt font's line height plus 5 units of padding. Every row is placed at
         ' txtTop + dh * n: title at n = 0, year and month at 2, first table header at 3.
-        Dim dh As Single = Mytxt_title10.GetHeight(e.Graphics) + 5
+        Dim dh As Single = Mytxt_title7.GetHeight(e.Graphics) + 5
 
 
-        e.Graphics.DrawString("月間家計簿", Mytxt_title16, Brushes.Black, txtLeft, txtTop)
-        e.Graphics.DrawString(ComboBox1.Text & "年" & ComboBox2.Text & "月", Mytxt_title10, Brushes.Black, txtLeft, txtTop + dh * 2)
-        Mytxt_title16.Dispose()
+        e.Graphics.DrawString("月間家計簿", Mytxt_title10, Brushes.Black, txtLeft, txtTop)
+        e.Graphics.DrawString(ComboBox1.Text & "年" & ComboBox2.Text & "月", Mytxt_title7, Brushes.Black, txtLeft, txtTop + dh * 2)
+        Mytxt_title10.Dispose()
 
         '線の描画
         Dim I5 As Integer
@@ -191,18 +191,18 @@ Public Class Form1
         'タイトルの描画
         GyouTOP = (txtTop + dh * itmline + 2)
         With e.Graphics
-            .DrawString("支出年月日（変動費）", Mytxt_title10, Brushes.Black, ptX1, GyouTOP)
-            .DrawString("食費", Mytxt_title10, Brushes.Black, ptX2, GyouTOP)
-            .DrawString("水道光熱費", Mytxt_title10, Brushes.Black, ptX3, GyouTOP)
-            .DrawString("交通費", Mytxt_title10, Brushes.Black, ptX4, GyouTOP)
-            .DrawString("日用品費", Mytxt_title10, Brushes.Black, ptX5, GyouTOP)
-            .DrawString("被服費", Mytxt_title10, Brushes.Black, ptX6, GyouTOP)
-            .DrawString("医療費", Mytxt_title10, Brushes.Black, ptX7, GyouTOP)
-            .DrawString("交際費", Mytxt_title10, Brushes.Black, ptX8, GyouTOP)
-            .DrawString("娯楽費", Mytxt_title10, Brushes.Black, ptX9, GyouTOP)
-            .DrawString("理美容費", Mytxt_title10, Brushes.Black, ptX10, GyouTOP)
-            .DrawString("特別費", Mytxt_title10, Brushes.Black, ptX11, GyouTOP)
-            .DrawString("支出計", Mytxt_title10, Brushes.Black, ptX12, GyouTOP)
+            .DrawString("支出年月日（変動費）", Mytxt_title7, Brushes.Black, ptX1, GyouTOP)
+            .DrawString("食費", Mytxt_title7, Brushes.Black, ptX2, GyouTOP)
+            .DrawString("水道光熱費", Mytxt_title7, Brushes.Black, ptX3, GyouTOP)
+            .DrawString("交通費", Mytxt_title7, Brushes.Black, ptX4, GyouTOP)
+            .DrawString("日用品費", Mytxt_title7, Brushes.Black, ptX5, GyouTOP)
+            .DrawString("被服費", Mytxt_title7, Brushes.Black, ptX6, GyouTOP)
+            .DrawString("医療費", Mytxt_title7, Brushes.Black, ptX7, GyouTOP)
+            .DrawString("交際費", Mytxt_title7, Brushes.Black, ptX8, GyouTOP)
+            .DrawString("娯楽費", Mytxt_title7, Brushes.Black, ptX9, GyouTOP)
+            .DrawString("理美容費", Mytxt_title7, Brushes.Black, ptX10, GyouTOP)
+            .DrawString("特別費", Mytxt_title7, Brushes.Black, ptX11, GyouTOP)
+            .DrawString("支出計", Mytxt_title7, Brushes.Black, ptX12, GyouTOP)
         End With
 
 
@@ -237,19 +237,19 @@ Public Class Form1
         'タイトルの描画
         GyouTOP = (txtTop + dh * itmline + 2)
         With e.Graphics
-            .DrawString("支出年月日（固定費）", Mytxt_title10, Brushes.Black, ptX1, GyouTOP)
-            .DrawString("住居費", Mytxt_title10, Brushes.Black, ptX2, GyouTOP)
-            .DrawString("通信費", Mytxt_title10, Brushes.Black, ptX3, GyouTOP)
-            .DrawString("保険料", Mytxt_title10, Brushes.Black, ptX4, GyouTOP)
-            .DrawString("教育費", Mytxt_title10, Brushes.Black, ptX5, GyouTOP)
-            .DrawString("自動車費", Mytxt_title10, Brushes.Black, ptX6, GyouTOP)
-            .DrawString("小遣い", Mytxt_title10, Brushes.Black, ptX7, GyouTOP)
-            .DrawString("借金返済", Mytxt_title10, Brushes.Black, ptX8, GyouTOP)
-            .DrawString("ペット費", Mytxt_title10, Brushes.Black, ptX9, GyouTOP)
-            .DrawString("特別費", Mytxt_title10, Brushes.Black, ptX10, GyouTOP)
+            .DrawString("支出年月日（固定費）", Mytxt_title7, Brushes.Black, ptX1, GyouTOP)
+            .DrawString("住居費", Mytxt_title7, Brushes.Black, ptX2, GyouTOP)
+            .DrawString("通信費", Mytxt_title7, Brushes.Black, ptX3, GyouTOP)
+            .DrawString("保険料", Mytxt_title7, Brushes.Black, ptX4, GyouTOP)
+            .DrawString("教育費", Mytxt_title7, Brushes.Black, ptX5, GyouTOP)
+            .DrawString("自動車費", Mytxt_title7, Brushes.Black, ptX6, GyouTOP)
+            .DrawString("小遣い", Mytxt_title7, Brushes.Black, ptX7, GyouTOP)
+            .DrawString("借金返済", Mytxt_title7, Brushes.Black, ptX8, GyouTOP)
+            .DrawString("ペット費", Mytxt_title7, Brushes.Black, ptX9, GyouTOP)
+            .DrawString("特別費", Mytxt_title7, Brushes.Black, ptX10, GyouTOP)
             ' The fixed-cost table has one fewer category, so its total sits at ptX11 and the
             ' ptX12 column is ruled but left blank.
-            .DrawString("支出計", Mytxt_title10, Brushes.Black, ptX11, GyouTOP)
+            .DrawString("支出計", Mytxt_title7, Brushes.Black, ptX11, GyouTOP)
         End With
 
         ' Data rows start one row below the header. Rows beyond 32 would fall below the ruled
@@ -257,35 +257,35 @@ Public Class Form1
         itmline = 4
         For I5 = 0 To DBcount1 - 1
             GyouTOP = (txtTop + dh * itmline + 2)
-            e.Graphics.DrawString(DB1(I5).sdate, Mytxt_title10, Brushes.Black, ptX1, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(0), Mytxt_title10, Brushes.Black, ptX2, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(1), Mytxt_title10, Brushes.Black, ptX3, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(2), Mytxt_title10, Brushes.Black, ptX4, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(3), Mytxt_title10, Brushes.Black, ptX5, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(4), Mytxt_title10, Brushes.Black, ptX6, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(5), Mytxt_title10, Brushes.Black, ptX7, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(6), Mytxt_title10, Brushes.Black, ptX8, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(7), Mytxt_title10, Brushes.Black, ptX9, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(8), Mytxt_title10, Brushes.Black, ptX10, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(9), Mytxt_title10, Brushes.Black, ptX11, GyouTOP)
-            e.Graphics.DrawString(DB1(I5).sum1(10), Mytxt_title10, Brushes.Black, ptX12, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sdate, Mytxt_title7, Brushes.Black, ptX1, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(0), Mytxt_title7, Brushes.Black, ptX2, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(1), Mytxt_title7, Brushes.Black, ptX3, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(2), Mytxt_title7, Brushes.Black, ptX4, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(3), Mytxt_title7, Brushes.Black, ptX5, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(4), Mytxt_title7, Brushes.Black, ptX6, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(5), Mytxt_title7, Brushes.Black, ptX7, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(6), Mytxt_title7, Brushes.Black, ptX8, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(7), Mytxt_title7, Brushes.Black, ptX9, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(8), Mytxt_title7, Brushes.Black, ptX10, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(9), Mytxt_title7, Brushes.Black, ptX11, GyouTOP)
+            e.Graphics.DrawString(DB1(I5).sum1(10), Mytxt_title7, Brushes.Black, ptX12, GyouTOP)
             itmline = itmline + 1
         Next
 
         itmline = 38
         For I5 = 0 To DBcount2 - 1
             GyouTOP = (txtTop + dh * itmline + 2)
-            e.Graphics.DrawString(DB2(I5).sdate, Mytxt_title10, Brushes.Black, ptX1, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(0), Mytxt_title10, Brushes.Black, ptX2, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(1), Mytxt_title10, Brushes.Black, ptX3, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(2), Mytxt_title10, Brushes.Black, ptX4, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(3), Mytxt_title10, Brushes.Black, ptX5, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(4), Mytxt_title10, Brushes.Black, ptX6, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(5), Mytxt_title10, Brushes.Black, ptX7, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(6), Mytxt_title10, Brushes.Black, ptX8, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(7), Mytxt_title10, Brushes.Black, ptX9, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(8), Mytxt_title10, Brushes.Black, ptX10, GyouTOP)
-            e.Graphics.DrawString(DB2(I5).sum1(9), Mytxt_title10, Brushes.Black, ptX11, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sdate, Mytxt_title7, Brushes.Black, ptX1, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(0), Mytxt_title7, Brushes.Black, ptX2, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(1), Mytxt_title7, Brushes.Black, ptX3, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(2), Mytxt_title7, Brushes.Black, ptX4, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(3), Mytxt_title7, Brushes.Black, ptX5, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(4), Mytxt_title7, Brushes.Black, ptX6, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(5), Mytxt_title7, Brushes.Black, ptX7, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(6), Mytxt_title7, Brushes.Black, ptX8, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(7), Mytxt_title7, Brushes.Black, ptX9, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(8), Mytxt_title7, Brushes.Black, ptX10, GyouTOP)
+            e.Graphics.DrawString(DB2(I5).sum1(9), Mytxt_title7, Brushes.Black, ptX11, GyouTOP)
             itmline = itmline + 1
         Next
 
@@ -294,7 +294,7 @@ Public Class Form1
         e.HasMorePages = False
         'ページ番号を初期化
         DBno1 = 0
-        Mytxt_title10.Dispose()
+        Mytxt_title7.Dispose()
     End Sub
 
     Private Sub Getmeisai()
