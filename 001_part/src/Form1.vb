@@ -121,7 +121,7 @@ Public Class Form1
         Dim printCount As Integer
         Dim fnt As Font
         Dim fnt2 As Font
-        Dim mate As System.Drawing.Pen
+        Dim thickPen As System.Drawing.Pen
         Dim X1 As Integer
         Dim X2 As Integer
         Dim X3 As Integer
@@ -149,7 +149,7 @@ Public Class Form1
         ' fnt2 is used for the subtitle, headings and all rows, and its height sets the row pitch.
         fnt2 = New Font("ＭＳ ゴシック", 7)
         ' The thick pen marks total rows.
-        mate = New Pen(Color.Black, 3)
+        thickPen = New Pen(Color.Black, 3)
 
         ' 開始位置
         x = e.MarginBounds.Left
@@ -266,7 +266,7 @@ Public Class Form1
             e.Graphics.DrawLine(Pens.Black, X1, lineY + sinc - 3, X15, lineY + sinc - 3)
             ' Total rows get the 3-pixel rule drawn over the thin one.
             If DB1(i1).breakpoint = 1 Then
-                e.Graphics.DrawLine(mate, X1, lineY + sinc - 3, X15, lineY + sinc - 3)
+                e.Graphics.DrawLine(thickPen, X1, lineY + sinc - 3, X15, lineY + sinc - 3)
             End If
 
             bline = bline + 1
@@ -280,7 +280,7 @@ Public Class Form1
                 ' 改ページする場合
                 e.HasMorePages = True
                 fnt2.Dispose()
-                mate.Dispose()
+                thickPen.Dispose()
 
                 Return
             End If
@@ -290,7 +290,7 @@ Public Class Form1
         ' Reset so the next preview or print starts again from the first row.
         startIndex = 0
         fnt2.Dispose()
-        mate.Dispose()
+        thickPen.Dispose()
 
     End Sub
 
