@@ -205,7 +205,7 @@ Public Class Form1
         Dim ye As Integer
 
         ' The vertical rules run from the heading row down to the bottom border.
-        yy = y + sinc * 2
+        yy = y + sinc * bline
         ye = lineY + sinc
 
         e.Graphics.DrawLine(Pens.Black, X1, yy, X1, ye)

@@ -172,7 +172,7 @@ Public Class Form1
             GyouTOP = (txtTop + dh * (itmline + I5))
             e.Graphics.DrawLine(Pens.Black, GyoX1, GyouTOP + dh, GyoX2, GyouTOP + dh)
         Next
-        Dim Gyou1 As Integer = (txtTop + dh * 3)
+        Dim Gyou1 As Integer = (txtTop + dh * itmline)
         Dim Gyou2 As Integer = (GyouTOP + dh)
         e.Graphics.DrawLine(Pens.Black, ptX1, Gyou1, ptX1, Gyou2)
         e.Graphics.DrawLine(Pens.Black, ptX2, Gyou1, ptX2, Gyou2)
