@@ -113,7 +113,6 @@ Public Class Form1
 
         ' Static, so the next row to print survives between page calls.
         Static startIndex As Integer = 0
-        Static page As Integer = 0
         Dim x As Integer
         Dim y As Integer
         Dim sinc As Single                      'ヘッダーの幅
@@ -275,7 +274,6 @@ Public Class Form1
 
             '改行してもよい状態になれば、改行して指定行数まで印刷
             If i1 <> DBcount1 - 1 AndAlso printCount = DB_LINE Then
-                page += 1
 
                 ' 改ページする場合
                 e.HasMorePages = True

@@ -116,7 +116,6 @@ Public Class Form1
     End Sub
 
     Private Sub PrintDocument1_PrintPage(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
-        Static DBno1 As Integer = 0
         Dim itmline As Integer
 
 
@@ -292,8 +291,6 @@ Public Class Form1
 
         '次ページが無いと宣言
         e.HasMorePages = False
-        'ページ番号を初期化
-        DBno1 = 0
         Mytxt_title7.Dispose()
     End Sub
 
